@@ -27,8 +27,8 @@ Public Class riffSignature
                 ' compared.
                 Return False
             End If
-            ' The size read from bytes 4–7 is stored as is. Forms tested before the +8 step below
-            ' keep it unchanged, or replace it.
+            ' The size read from bytes 4–7 is stored as is. The Cubase test before the +8 step below
+            ' replaces it.
             file_recovery_new.calculated_file_size = le(Buffer, 4, 7)
             file_recovery_new.file_type = "RIFF"
             mem_test = "NUND"
@@ -43,8 +43,11 @@ Public Class riffSignature
                 Return True
             End If
 
+            ' The size field excludes the 8 bytes of the chunk id and the field itself. A field of
+            ' 1000 gives 1008. Every form tested after this line gets the extra 8, so moving a
+            ' test above or below it changes that form's size.
+            file_recovery_new.calculated_file_size = file_recovery_new.calculated_file_size + 8
             mem_test = "ACON"
-            ' ACON is tested before the +8 adjustment, so .ani results keep the raw size field.
             If memcmp(Buffer, mem_test, 8) Then
                 file_recovery_new.extension = "ani"
                 file_recovery_new.description = "Ani 文件"
@@ -52,10 +55,6 @@ Public Class riffSignature
                 Return True
             End If
 
-            ' The size field excludes the 8 bytes of the chunk id and the field itself. A field of
-            ' 1000 gives 1008. Every form tested after this line gets the extra 8, so moving a
-            ' test above or below it changes that form's size.
-            file_recovery_new.calculated_file_size = file_recovery_new.calculated_file_size + 8
             mem_test = "AVI "
             If memcmp(Buffer, mem_test, 8) Then
                 file_recovery_new.extension = "avi"

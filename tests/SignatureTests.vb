@@ -41,14 +41,15 @@ Public Class SignatureTests
         Assert.False(New riffSignature().headerCheck(riff(id, form, {0, 0, 3, &HE8}), 0, New clsFileRecovery(), New clsFileRecovery()))
     End Sub
 
+    ' The size field is 1000, big-endian for RIFX and Cubase, little-endian for the rest.
     <Theory>
-    <InlineData("RIFX", "Egg!", "aep", 1008L)>
-    <InlineData("RIFF", "NUND", "cpr", 1012L)>
-    <InlineData("RIFF", "ZZZZ", "avi", 3892510728L)>
-    Public Sub riffFormsChooseTypeAndSize(ByVal id As String, ByVal form As String, ByVal ext As String, ByVal size As Long)
+    <InlineData("RIFX", "Egg!", New Byte() {0, 0, 3, &HE8}, "aep", 1008L)>
+    <InlineData("RIFF", "NUND", New Byte() {0, 0, 3, &HE8}, "cpr", 1012L)>
+    <InlineData("RIFF", "ACON", New Byte() {&HE8, 3, 0, 0}, "ani", 1008L)>
+    <InlineData("RIFF", "ZZZZ", New Byte() {&HE8, 3, 0, 0}, "avi", 1008L)>
+    Public Sub riffFormsChooseTypeAndSize(ByVal id As String, ByVal form As String, ByVal sizeField As Byte(), ByVal ext As String, ByVal size As Long)
         Dim found As New clsFileRecovery()
-        ' size field 1000 big-endian, which read little-endian is 0xE8030000
-        Assert.True(New riffSignature().headerCheck(riff(id, form, {0, 0, 3, &HE8}), 0, New clsFileRecovery(), found))
+        Assert.True(New riffSignature().headerCheck(riff(id, form, sizeField), 0, New clsFileRecovery(), found))
         Assert.Equal(ext, found.extension)
         Assert.Equal(size, found.calculated_file_size)
     End Sub
@@ -95,6 +96,18 @@ Public Class SignatureTests
         Dim found As New clsFileRecovery()
         Assert.True(New zipSignature().headerCheck(Buffer, 0, New clsFileRecovery(), found))
         Assert.Equal("zip", found.extension)
+    End Sub
+
+    <Theory>
+    <InlineData("application/vnd.oasis.opendocument.text", "odt")>
+    Public Sub mimetypeEntryGivesOpenOfficeType(ByVal mimetype As String, ByVal ext As String)
+        Dim Buffer As Byte() = zip("mimetype")
+        ' stored entry: the compressed size at 18–21 is the mimetype's length
+        Buffer(18) = CByte(mimetype.Length)
+        put(Buffer, 38, mimetype)
+        Dim found As New clsFileRecovery()
+        zipSignature.getFRDetails(Buffer, found)
+        Assert.Equal(ext, found.extension)
     End Sub
 
     <Theory>
