@@ -98,16 +98,15 @@ Public Class SignatureTests
         Assert.Equal("zip", found.extension)
     End Sub
 
-    <Theory>
-    <InlineData("application/vnd.oasis.opendocument.text", "odt")>
-    Public Sub mimetypeEntryGivesOpenOfficeType(ByVal mimetype As String, ByVal ext As String)
+    <Fact>
+    Public Sub mimetypeEntryGivesOpenDocumentType()
         Dim Buffer As Byte() = zip("mimetype")
-        ' stored entry: the compressed size at 18–21 is the mimetype's length
-        Buffer(18) = CByte(mimetype.Length)
-        put(Buffer, 38, mimetype)
+        ' stored entry: the compressed size at 18–21 is the mimetype's length, 39
+        Buffer(18) = 39
+        put(Buffer, 38, "application/vnd.oasis.opendocument.text")
         Dim found As New clsFileRecovery()
         zipSignature.getFRDetails(Buffer, found)
-        Assert.Equal(ext, found.extension)
+        Assert.Equal("odt", found.extension)
     End Sub
 
     <Theory>
