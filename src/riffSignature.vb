@@ -21,10 +21,10 @@ Public Class riffSignature
                 And Buffer(9) >= &H41 And Buffer(9) <= &H5A _
                 And Buffer(10) >= &H41 And Buffer(10) <= &H5A _
                 And (Buffer(11) >= &H41 And Buffer(11) <= &H5A Or Buffer(11) = &H20 _
-                Or Buffer(11) >= 48 And Buffer(11) <= 57)) Then
+                Or Buffer(11) >= 48 And Buffer(11) <= 57)) And Not memcmp(Buffer, "cdr6", 8) Then
                 ' Bytes 8–10 must be upper-case A–Z. Byte 11 may also be a space or a digit 0–9
-                ' (48–57), so "AVI " passes. Anything else is rejected before any form is
-                ' compared.
+                ' (48–57), so "AVI " passes, and so does the lower-case "cdr6" of CorelDraw 6.
+                ' Anything else is rejected before any form is compared.
                 Return False
             End If
             ' The size read from bytes 4–7 is stored as is. The Cubase test before the +8 step below

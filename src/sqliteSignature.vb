@@ -39,14 +39,14 @@ Public Class sqliteSignature
                         &H6F, &H72, &H6D, &H61, _
                         &H74, &H20, &H33}
         Dim pagesize As Integer
-        Dim numpage As Integer
+        Dim numpage As Long
 
         If memcmp(Buffer, SQLITE_FF_HEADER, 0) Then
             ' Page size comes from bytes 16–17. Two bytes cannot hold 65536, so the value 1 stands
             ' for it.
             pagesize = CInt(evaluateBytes(Buffer, 16, 17))
             If pagesize = 1 Then pagesize = 65536
-            numpage = CInt(evaluateBytes(Buffer, 28, 31))
+            numpage = CLng(evaluateBytes(Buffer, 28, 31))
             ' The size is the page count times the page size, e.g. 25 pages of 4096 bytes gives
             ' 102400 bytes.
             file_recovery_new.calculated_file_size = (numpage * pagesize)

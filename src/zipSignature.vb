@@ -74,14 +74,14 @@ Public Class zipSignature
     ''' share a length, like "mimetype" and "Song.xml", are told apart by the name.
     ''' </summary>
     Public Shared Sub getFRDetails(ByVal Buffer As Byte(), ByRef file_recovery_new As clsFileRecovery)
-        Dim fnlen As Integer
+        Dim fnlen As Long
         Dim slen As Integer
         file_recovery_new.min_filesize = 21
 
         slen = CInt(le(Buffer, 26, 27))
         If slen = 8 And memcmp(Buffer, "mimetype", 30) Then ' distinguish between new and old style open office files 
             ' Some type of open office file
-            fnlen = CInt(le(Buffer, 18, 21))
+            fnlen = CLng(le(Buffer, 18, 21))
             ' The mimetype content is read at offset 38, which is 30 plus the 8 bytes of the name
             ' "mimetype".
             If fnlen = 28 And memcmp(Buffer, "application/vnd.sun.xml.calc", 38) Then

@@ -54,16 +54,19 @@ Public Class SignatureTests
         Assert.Equal(size, found.calculated_file_size)
     End Sub
 
+    ' The last case is a 4 GB database: 1048576 pages of 4096 bytes.
     <Theory>
-    <InlineData(&H10, 0, 25, 102400L)>
-    <InlineData(0, 1, 2, 131072L)>
-    Public Sub sqliteSizeIsPagesTimesPageSize(ByVal pagesize16 As Byte, ByVal pagesize17 As Byte, ByVal pages As Byte, ByVal size As Long)
+    <InlineData(&H10, 0, New Byte() {0, 0, 0, 25}, 102400L)>
+    <InlineData(0, 1, New Byte() {0, 0, 0, 2}, 131072L)>
+    <InlineData(&H10, 0, New Byte() {0, &H10, 0, 0}, 4294967296L)>
+    Public Sub sqliteSizeIsPagesTimesPageSize(ByVal pagesize16 As Byte, ByVal pagesize17 As Byte, ByVal pages As Byte(), ByVal size As Long)
         Dim Buffer(4095) As Byte
         put(Buffer, 0, "SQLite format 3" & Chr(0))
         ' page size big-endian at 16–17: 0x1000 is 4096, 0x0001 stands for 65536
         Buffer(16) = pagesize16
         Buffer(17) = pagesize17
-        Buffer(31) = pages
+        ' page count big-endian at 28–31
+        pages.CopyTo(Buffer, 28)
         Dim found As New clsFileRecovery()
         Assert.True(New sqliteSignature().headerCheck(Buffer, 0, New clsFileRecovery(), found))
         Assert.Equal("sqlite", found.extension)
@@ -107,6 +110,10 @@ Public Class SignatureTests
         Dim found As New clsFileRecovery()
         zipSignature.getFRDetails(Buffer, found)
         Assert.Equal("odt", found.extension)
+        ' a ZIP64 entry leaves 0xFFFFFFFF at 18–21, which fits no known length: the Writer fallback
+        System.Array.Fill(Buffer, CByte(&HFF), 18, 4)
+        zipSignature.getFRDetails(Buffer, found)
+        Assert.Equal("sxw", found.extension)
     End Sub
 
     <Theory>
