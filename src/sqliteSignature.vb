@@ -46,7 +46,7 @@ Public Class sqliteSignature
             ' for it.
             pagesize = CInt(evaluateBytes(Buffer, 16, 17))
             If pagesize = 1 Then pagesize = 65536
-            numpage = CLng(evaluateBytes(Buffer, 28, 31))
+            numpage = evaluateBytes(Buffer, 28, 31)
             ' The size is the page count times the page size, e.g. 25 pages of 4096 bytes gives
             ' 102400 bytes.
             file_recovery_new.calculated_file_size = (numpage * pagesize)

@@ -81,7 +81,7 @@ Public Class zipSignature
         slen = CInt(le(Buffer, 26, 27))
         If slen = 8 And memcmp(Buffer, "mimetype", 30) Then ' distinguish between new and old style open office files 
             ' Some type of open office file
-            fnlen = CLng(le(Buffer, 18, 21))
+            fnlen = le(Buffer, 18, 21)
             ' The mimetype content is read at offset 38, which is 30 plus the 8 bytes of the name
             ' "mimetype".
             If fnlen = 28 And memcmp(Buffer, "application/vnd.sun.xml.calc", 38) Then
