@@ -74,52 +74,52 @@ Public Class zipSignature
     ''' share a length, like "mimetype" and "Song.xml", are told apart by the name.
     ''' </summary>
     Public Shared Sub getFRDetails(ByVal Buffer As Byte(), ByRef file_recovery_new As clsFileRecovery)
-        Dim fnlen As Long
+        Dim mimetype_len As Long
         Dim slen As Integer
         file_recovery_new.min_filesize = 21
 
         slen = CInt(le(Buffer, 26, 27))
         If slen = 8 And memcmp(Buffer, "mimetype", 30) Then ' distinguish between new and old style open office files 
             ' Some type of open office file
-            fnlen = le(Buffer, 18, 21)
+            mimetype_len = le(Buffer, 18, 21)
             ' The mimetype content is read at offset 38, which is 30 plus the 8 bytes of the name
             ' "mimetype".
-            If fnlen = 28 And memcmp(Buffer, "application/vnd.sun.xml.calc", 38) Then
+            If mimetype_len = 28 And memcmp(Buffer, "application/vnd.sun.xml.calc", 38) Then
                 file_recovery_new.extension = "sxc"
                 file_recovery_new.description = "OpenOffice Calc 文件"
                 file_recovery_new.catNd = "officeNode"
                 file_recovery_new.file_type = "ZIP"
-            ElseIf fnlen = 28 And memcmp(Buffer, "application/vnd.sun.xml.draw", 38) Then
+            ElseIf mimetype_len = 28 And memcmp(Buffer, "application/vnd.sun.xml.draw", 38) Then
                 file_recovery_new.extension = "sxd"
                 file_recovery_new.description = "OpenOffice Draw 文件"
                 file_recovery_new.catNd = "officeNode"
                 file_recovery_new.file_type = "ZIP"
-            ElseIf fnlen = 31 And memcmp(Buffer, "application/vnd.sun.xml.impress", 38) Then
+            ElseIf mimetype_len = 31 And memcmp(Buffer, "application/vnd.sun.xml.impress", 38) Then
                 file_recovery_new.extension = "sxi"
                 file_recovery_new.description = "OpenOffice Impress 文件"
                 file_recovery_new.catNd = "officeNode"
                 file_recovery_new.file_type = "ZIP"
-            ElseIf fnlen = 30 And memcmp(Buffer, "application/vnd.sun.xml.writer", 38) Then
+            ElseIf mimetype_len = 30 And memcmp(Buffer, "application/vnd.sun.xml.writer", 38) Then
                 file_recovery_new.extension = "sxw"
                 file_recovery_new.description = "OpenOffice Writer 文件"
                 file_recovery_new.catNd = "officeNode"
                 file_recovery_new.file_type = "ZIP"
-            ElseIf fnlen = 39 And memcmp(Buffer, "application/vnd.oasis.opendocument.text", 38) Then
+            ElseIf mimetype_len = 39 And memcmp(Buffer, "application/vnd.oasis.opendocument.text", 38) Then
                 file_recovery_new.extension = "odt"
                 file_recovery_new.description = "OpenOffice Text 文件"
                 file_recovery_new.catNd = "officeNode"
                 file_recovery_new.file_type = "ZIP"
-            ElseIf fnlen = 43 And memcmp(Buffer, "application/vnd.oasis.opendocument.graphics", 38) Then
+            ElseIf mimetype_len = 43 And memcmp(Buffer, "application/vnd.oasis.opendocument.graphics", 38) Then
                 file_recovery_new.extension = "odg"
                 file_recovery_new.description = "OpenOffice Graphics 文件"
                 file_recovery_new.catNd = "officeNode"
                 file_recovery_new.file_type = "ZIP"
-            ElseIf fnlen = 46 And memcmp(Buffer, "application/vnd.oasis.opendocument.spreadsheet", 38) Then
+            ElseIf mimetype_len = 46 And memcmp(Buffer, "application/vnd.oasis.opendocument.spreadsheet", 38) Then
                 file_recovery_new.extension = "ods"
                 file_recovery_new.description = "OpenOffice Spreadsheet 文件"
                 file_recovery_new.catNd = "officeNode"
                 file_recovery_new.file_type = "ZIP"
-            ElseIf fnlen = 47 And memcmp(Buffer, "application/vnd.oasis.opendocument.presentation", 38) Then
+            ElseIf mimetype_len = 47 And memcmp(Buffer, "application/vnd.oasis.opendocument.presentation", 38) Then
                 file_recovery_new.extension = "odp"
                 file_recovery_new.description = "OpenOffice Presentation 文件"
                 file_recovery_new.catNd = "officeNode"
