@@ -12,9 +12,7 @@ Public Class riffSignature
     ''' always taken from bytes 4–7.
     ''' </summary>
     Function headerCheck(ByVal Buffer As Byte(), ByVal safe_header_only As Short, ByRef file_recovery As clsFileRecovery, ByRef file_recovery_new As clsFileRecovery) As Boolean Implements ISignature.headerCheck
-        Dim mem_test As String = "RIFF"
-
-        If memcmp(Buffer, mem_test, 0) Then
+        If memcmp(Buffer, "RIFF", 0) Then
 
             ' make sure the 4-cc is allowed for RIFF
             If Not (Buffer(8) >= &H41 And Buffer(8) <= &H5A _
@@ -31,9 +29,8 @@ Public Class riffSignature
             ' replaces it.
             file_recovery_new.calculated_file_size = le(Buffer, 4, 7)
             file_recovery_new.file_type = "RIFF"
-            mem_test = "NUND"
             ' Set the file type information
-            If memcmp(Buffer, mem_test, 8) Then
+            If memcmp(Buffer, "NUND", 8) Then
                 file_recovery_new.extension = "cpr"
                 file_recovery_new.description = "Cubase 项目文件"
                 file_recovery_new.catNd = "miscNode"
@@ -47,50 +44,44 @@ Public Class riffSignature
             ' 1000 gives 1008. Every form tested after this line gets the extra 8, so moving a
             ' test above or below it changes that form's size.
             file_recovery_new.calculated_file_size = file_recovery_new.calculated_file_size + 8
-            mem_test = "ACON"
-            If memcmp(Buffer, mem_test, 8) Then
+            If memcmp(Buffer, "ACON", 8) Then
                 file_recovery_new.extension = "ani"
                 file_recovery_new.description = "Ani 文件"
                 file_recovery_new.catNd = "videoNode"
                 Return True
             End If
 
-            mem_test = "AVI "
-            If memcmp(Buffer, mem_test, 8) Then
+            If memcmp(Buffer, "AVI ", 8) Then
                 file_recovery_new.extension = "avi"
                 file_recovery_new.description = "Avi 文件"
                 file_recovery_new.catNd = "videoNode"
                 Return True
             End If
 
-            mem_test = "CDDA"
-            If memcmp(Buffer, mem_test, 8) Then
+            If memcmp(Buffer, "CDDA", 8) Then
                 file_recovery_new.extension = "cda"
                 file_recovery_new.description = "cda 文件"
                 file_recovery_new.catNd = "miscNode"
                 Return True
             End If
 
-            mem_test = "CDR"
             ' "CDR" is only three bytes, so any fourth character that passed the form check
             ' matches here.
-            If memcmp(Buffer, mem_test, 8) Or memcmp(Buffer, "cdr6", 8) Then
+            If memcmp(Buffer, "CDR", 8) Or memcmp(Buffer, "cdr6", 8) Then
                 file_recovery_new.extension = "cdr"
                 file_recovery_new.description = "Coredraw 文件"
                 file_recovery_new.catNd = "pictureNode"
                 Return True
             End If
 
-            mem_test = "RMP3"
-            If memcmp(Buffer, mem_test, 8) Or memcmp(Buffer, "WAVE", 8) Then
+            If memcmp(Buffer, "RMP3", 8) Or memcmp(Buffer, "WAVE", 8) Then
                 file_recovery_new.extension = "wav"
                 file_recovery_new.description = "Wave 文件"
                 file_recovery_new.catNd = "musicNode"
                 Return True
             End If
 
-            mem_test = "RMID"
-            If memcmp(Buffer, mem_test, 8) Then
+            If memcmp(Buffer, "RMID", 8) Then
                 file_recovery_new.extension = "mid"
                 file_recovery_new.description = "MIDI 文件"
                 file_recovery_new.catNd = "musicNode"
@@ -98,25 +89,22 @@ Public Class riffSignature
             End If
 
             ' This really IS an IDF File
-            mem_test = "IDF LIST"
             ' This needle is 8 bytes long, so it compares offsets 8–15, not just the form type.
-            If memcmp(Buffer, mem_test, 8) Then
+            If memcmp(Buffer, "IDF LIST", 8) Then
                 file_recovery_new.extension = "idf"
                 file_recovery_new.description = "idf 文件"
                 file_recovery_new.catNd = "miscNode"
                 Return True
             End If
 
-            mem_test = "AGNX"
-            If memcmp(Buffer, mem_test, 8) Then
+            If memcmp(Buffer, "AGNX", 8) Then
                 file_recovery_new.extension = "agn"
                 file_recovery_new.description = "agn 文件"
                 file_recovery_new.catNd = "miscNode"
                 Return True
             End If
 
-            mem_test = "MDLX"
-            If memcmp(Buffer, mem_test, 8) Then
+            If memcmp(Buffer, "MDLX", 8) Then
                 file_recovery_new.extension = "mdl"
                 file_recovery_new.description = "mdl 文件"
                 file_recovery_new.catNd = "miscNode"
@@ -124,8 +112,7 @@ Public Class riffSignature
             End If
 
             ' This really IS a QCP File
-            mem_test = "QLCM"
-            If memcmp(Buffer, mem_test, 8) Then
+            If memcmp(Buffer, "QLCM", 8) Then
                 file_recovery_new.extension = "qcp"
                 file_recovery_new.description = "QCP 文件"
                 file_recovery_new.catNd = "miscNode"
